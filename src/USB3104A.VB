@@ -1,4 +1,4 @@
-Module USB3104A
+Public Module USB3104A
 
 
 #Region "USB3104A Constant Definitions"

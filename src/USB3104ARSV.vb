@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' Every member binds by name to USB3104A.dll, which is resolved on first call, so a missing DLL
 ''' shows up only when a function is first used, not at startup.
 ''' </summary>
-Module USB3104ARSV
+Public Module USB3104ARSV
 #Region "USB3104A Constant Define"
 
 #Region "USB3104A File Define"
