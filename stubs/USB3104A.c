@@ -320,11 +320,16 @@ static int initTask(CARD *c, int s, const void *p, void **pSampEvent)
     return 1;
 }
 
+static TASK *task(CARD *c, int s, int needRun) /* the side's task, refused unless set up (or running) */
+{
+    if (c && !(needRun ? c->t[s].run : c->t[s].init)) { errno = ERROR_TASK_FAIL; return NULL; }
+    return c ? &c->t[s] : NULL;
+}
+
 static int start(CARD *c, int s)
 {
-    if (!c) return 0;
-    TASK *t = &c->t[s];
-    if (!t->init) FAIL(ERROR_TASK_FAIL);
+    TASK *t = task(c, s, 0);
+    if (!t) return 0;
     if (s) aoOut(c);
     t->run = 1; t->trig = !t->trigEn; t->t0 = now(); t->taken = 0; t->nStart++;
     return 1;
@@ -332,18 +337,16 @@ static int start(CARD *c, int s)
 
 static int softTrig(CARD *c, int s)
 {
-    if (!c) return 0;
-    TASK *t = &c->t[s];
-    if (!t->run) FAIL(ERROR_TASK_FAIL);
+    TASK *t = task(c, s, 1);
+    if (!t) return 0;
     if (!t->trig) { t->trig = 1; t->t0 = now(); }
     return 1;
 }
 
 static int stop(CARD *c, int s)
 {
-    if (!c) return 0;
-    TASK *t = &c->t[s];
-    if (!t->init) FAIL(ERROR_TASK_FAIL);
+    TASK *t = task(c, s, 0);
+    if (!t) return 0;
     if (t->run) { t->tStop = now(); t->run = 0; }
     t->nStop++;
     return 1;
@@ -351,9 +354,8 @@ static int stop(CARD *c, int s)
 
 static int release(CARD *c, int s)
 {
-    if (!c) return 0;
-    TASK *t = &c->t[s];
-    if (!t->init) FAIL(ERROR_TASK_FAIL);
+    TASK *t = task(c, s, 0);
+    if (!t) return 0;
     if (s) aoOut(c);
     t->init = t->run = t->trig = 0; t->nRelease++;
     return 1;
@@ -373,8 +375,7 @@ static int status(CARD *c, int s, STATUS *st)
 
 static int waitDone(CARD *c, int s, double fTimeout)
 {
-    if (!c) return 0;
-    if (!c->t[s].init) FAIL(ERROR_TASK_FAIL);
+    if (!task(c, s, 0)) return 0;
     for (double end = now() + fTimeout; !done(c, s); usleep(1000))
         if (now() >= end) FAIL(ERROR_TASK_FAIL);
     return 1;
@@ -398,8 +399,7 @@ static double signal(CARD *c, U32 nChannel) /* volts of the sample signal for th
 
 static int aiRead(CARD *c, double *volts, int32_t *codes, U32 n, U32 *pRead, U32 *pAvail, double fTimeout)
 {
-    if (!c) return 0;
-    if (!c->t[0].run) FAIL(ERROR_TASK_FAIL);
+    if (!task(c, 0, 1)) return 0;
     uint64_t a = await(c, 0, &n, fTimeout);
     *pRead = 0; *pAvail = (U32)a;
     if (a < n) FAIL(ERROR_NO_AVAILABLE_SAMPS);
