@@ -94,12 +94,12 @@ Public Module USB3104ARSV
 #Region "USB3104A File Define"
 
     'File open and create
-    Public Declare Function USB3104A_FILE_Create Lib "USB3104A.dll" (<MarshalAs(UnmanagedType.AnsiBStr)> ByRef strFileName As String, ByVal nOptMode As Integer) As IntPtr
+    Public Declare Function USB3104A_FILE_Create Lib "USB3104A.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal strFileName As String, ByVal nOptMode As Integer) As IntPtr
 
     '/File read and write
-    Public Declare Function USB3104A_FILE_Read Lib "USB3104A.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
+    Public Declare Function USB3104A_FILE_Read Lib "USB3104A.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
 
-    Public Declare Function USB3104A_FILE_Write Lib "USB3104A.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
+    Public Declare Function USB3104A_FILE_Write Lib "USB3104A.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInteger) As UInteger
 
     'Get File length
     Public Declare Function USB3104A_FILE_GetLength Lib "USB3104A.dll" (ByVal hFile As IntPtr) As ULong
@@ -108,7 +108,7 @@ Public Module USB3104ARSV
     Public Declare Function USB3104A_FILE_SetOffset Lib "USB3104A.dll" (ByVal hFile As IntPtr, ByVal nOffsetBytes As Long, ByVal nBaseMode As Integer) As Boolean
 
     '/Get Disk Free Bytes
-    Public Declare Function USB3104A_FILE_GetDiskFreeBytes Lib "USB3104A.dll" (<MarshalAs(UnmanagedType.AnsiBStr)> ByRef strDiskName As String) As ULong
+    Public Declare Function USB3104A_FILE_GetDiskFreeBytes Lib "USB3104A.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal strDiskName As String) As ULong
 
     'Close File
     Public Declare Function USB3104A_FILE_Release Lib "USB3104A.dll" (ByVal hFile As IntPtr) As Boolean

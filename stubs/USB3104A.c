@@ -641,12 +641,12 @@ int USB3104A_DEV_Release(void *h)
     return 1;
 }
 
-/* Data files: the handle is the FILE*, the names come as ANSI BSTRs by reference */
-void *USB3104A_FILE_Create(char **strFileName, int nOptMode)
+/* Data files: the handle is the FILE*, the names come as plain ANSI strings */
+void *USB3104A_FILE_Create(const char *strFileName, int nOptMode)
 {
     static const int flags[5] = { 0, O_CREAT | O_EXCL, O_CREAT | O_TRUNC, 0, O_CREAT };
     if (nOptMode < 1 || nOptMode > 4) { errno = EINVAL; return NULL; }
-    int fd = open(*strFileName, O_RDWR | flags[nOptMode], 0644);
+    int fd = open(strFileName, O_RDWR | flags[nOptMode], 0644);
     return fd < 0 ? NULL : fdopen(fd, "r+b");
 }
 
@@ -669,10 +669,10 @@ int USB3104A_FILE_SetOffset(FILE *hFile, int64_t nOffsetBytes, int nBaseMode)
     return fseeko(hFile, nOffsetBytes, whence[nBaseMode]) == 0;
 }
 
-uint64_t USB3104A_FILE_GetDiskFreeBytes(char **strDiskName)
+uint64_t USB3104A_FILE_GetDiskFreeBytes(const char *strDiskName)
 {
     struct statvfs fs;
-    return statvfs(*strDiskName, &fs) ? 0 : (uint64_t)fs.f_bavail * fs.f_frsize;
+    return statvfs(strDiskName, &fs) ? 0 : (uint64_t)fs.f_bavail * fs.f_frsize;
 }
 
 /* Auxiliary calls */

@@ -2,22 +2,25 @@ Public Class FileAuxTests
     <Fact>
     Public Sub WritesSeeksAndReadsADataFile()
         Dim folder = IO.Directory.CreateTempSubdirectory().FullName, name = IO.Path.Combine(folder, "data.bin")
+        Dim buffer = Marshal.AllocHGlobal(16)
         Try
-            Dim f = USB3104A_FILE_Create(name, USB3104A_FILE_OPTMODE_CREATE_NEW), value As IntPtr
+            Dim f = USB3104A_FILE_Create(name, USB3104A_FILE_OPTMODE_CREATE_NEW)
             Assert.NotEqual(IntPtr.Zero, f)
-            Assert.Equal(8UI, USB3104A_FILE_Write(f, New IntPtr(111), 8))
-            Assert.Equal(8UI, USB3104A_FILE_Write(f, New IntPtr(-222), 8))
+            Marshal.WriteInt64(buffer, 0, 111)
+            Marshal.WriteInt64(buffer, 8, -222)
+            Assert.Equal(16UI, USB3104A_FILE_Write(f, buffer, 16))
             Assert.Equal(16UL, USB3104A_FILE_GetLength(f))
+            Marshal.Copy(New Byte(15) {}, 0, buffer, 16)
             Assert.True(USB3104A_FILE_SetOffset(f, 0, USB3104A_FILE_BASEMODE_BEGIN))
-            Assert.Equal(8UI, USB3104A_FILE_Read(f, value, 8))
-            Assert.Equal(New IntPtr(111), value)
-            Assert.True(USB3104A_FILE_SetOffset(f, -8, USB3104A_FILE_BASEMODE_CURRENT))
-            Assert.Equal(8UI, USB3104A_FILE_Read(f, value, 8))
-            Assert.Equal(New IntPtr(111), value)
+            Assert.Equal(16UI, USB3104A_FILE_Read(f, buffer, 16))
+            Assert.Equal({111L, -222L}, {Marshal.ReadInt64(buffer, 0), Marshal.ReadInt64(buffer, 8)})
+            Assert.True(USB3104A_FILE_SetOffset(f, -16, USB3104A_FILE_BASEMODE_CURRENT))
+            Assert.Equal(8UI, USB3104A_FILE_Read(f, buffer + 8, 8))
+            Assert.Equal(111L, Marshal.ReadInt64(buffer, 8))
             Assert.True(USB3104A_FILE_SetOffset(f, -8, USB3104A_FILE_BASEMODE_END))
-            Assert.Equal(8UI, USB3104A_FILE_Read(f, value, 8))
-            Assert.Equal(New IntPtr(-222), value)
-            Assert.Equal(0UI, USB3104A_FILE_Read(f, value, 8))
+            Assert.Equal(8UI, USB3104A_FILE_Read(f, buffer, 8))
+            Assert.Equal(-222L, Marshal.ReadInt64(buffer, 0))
+            Assert.Equal(0UI, USB3104A_FILE_Read(f, buffer, 8))
             Assert.True(USB3104A_FILE_Release(f))
 
             Assert.Equal(IntPtr.Zero, USB3104A_FILE_Create(name, USB3104A_FILE_OPTMODE_CREATE_NEW))
@@ -29,6 +32,7 @@ Public Class FileAuxTests
             Assert.Equal(0UL, USB3104A_FILE_GetLength(f))
             Assert.True(USB3104A_FILE_Release(f))
         Finally
+            Marshal.FreeHGlobal(buffer)
             IO.Directory.Delete(folder, True)
         End Try
     End Sub
