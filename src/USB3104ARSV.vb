@@ -10,20 +10,20 @@ Public Module USB3104ARSV
 
 #Region "USB3104A File Define"
     'File Operation Mode
-    Public Const USB3104A_FILE_OPTMODE_CREATE_NEW As Integer = &H1       'Creates a new file. The function fails if a specified file exists.
     ''' <summary>
     ''' Values 1 to 4 go to USB3104A_FILE_Create as nOptMode; no mode is defined for 0.
     ''' </summary>
+    Public Const USB3104A_FILE_OPTMODE_CREATE_NEW As Integer = &H1       'Creates a new file. The function fails if a specified file exists.
     Public Const USB3104A_FILE_OPTMODE_CREATE_ALWAYS As Integer = &H2    'Creates a new file. The function overwrites the file if it exists.
     Public Const USB3104A_FILE_OPTMODE_OPEN_EXISTING As Integer = &H3   'Opens the file. If not existing, fail.
     Public Const USB3104A_FILE_OPTMODE_OPEN_ALWAYS As Integer = &H4     'Opens the file, if not existing, then create
 
     'File Pointer MoveMode
-    Public Const USB3104A_FILE_BASEMODE_BEGIN As Integer = &H0       'Move according to the beginning of the file.
     ''' <summary>
     ''' Values 0 to 2 go to USB3104A_FILE_SetOffset as nBaseMode; its offset is a signed Long, so it
     ''' can be negative relative to CURRENT or END.
     ''' </summary>
+    Public Const USB3104A_FILE_BASEMODE_BEGIN As Integer = &H0       'Move according to the beginning of the file.
     Public Const USB3104A_FILE_BASEMODE_CURRENT As Integer = &H1     'Move according to the current position of the file pointer.
     Public Const USB3104A_FILE_BASEMODE_END As Integer = &H2         'Move according to the end of the file.
 
@@ -32,11 +32,11 @@ Public Module USB3104ARSV
 #Region "USB3104A Auxiliary Define"
 
     'Unit Type Define
-    Public Const USB3104A_UNIT_TYPE_NS As Integer = 0
     ''' <summary>
     ''' Values 0 to 7 go to USB3104A_AUX_GetCPUTime as nUnitType; the unit actually used comes back
     ''' through pRetUnitType, so read that back, especially with AUTO.
     ''' </summary>
+    Public Const USB3104A_UNIT_TYPE_NS As Integer = 0
     Public Const USB3104A_UNIT_TYPE_US As Integer = 1
     Public Const USB3104A_UNIT_TYPE_MS As Integer = 2
     Public Const USB3104A_UNIT_TYPE_S As Integer = 3
