@@ -417,9 +417,8 @@ static int aiRead(CARD *c, double *volts, int32_t *codes, U32 n, U32 *pRead, U32
 
 static int aoWrite(CARD *c, const double *volts, const int16_t *codes, U32 n, U32 *pWritten, U32 *pAvail, double fTimeout)
 {
-    if (!c) return 0;
-    TASK *t = &c->t[1];
-    if (!t->init || (t->mode == ONE_DEMAND && !t->run)) FAIL(ERROR_TASK_FAIL);
+    TASK *t = task(c, 1, c && c->t[1].mode == ONE_DEMAND); /* ONE_DEMAND writes need a started task */
+    if (!t) return 0;
     int en[2], m = 0;
     for (int ch = 0; ch < 2; ch++)
         if (c->ao.CHParam[ch].bChannelEn) en[m++] = ch;
